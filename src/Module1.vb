@@ -6,8 +6,7 @@ Module Module1
         Dim scope As Ivi.Scope.Interop.IIviScope = CType(driver, Ivi.Scope.Interop.IIviScope)
 
         Try
-            With _
-             CType(driver, Agilent.AgilentInfiniium.Interop.IAgilentInfiniium)
+            With driver
                 Console.Write("Identifier:  " & .Identity.Identifier)
                 Console.WriteLine("  Revision: " & .Identity.Revision)
                 Console.WriteLine("Description: " & .Identity.Description)
@@ -26,7 +25,7 @@ Module Module1
 
             AgilentScopeReadWfm(driver, "UserChannel1")
 
-            With CType(driver, Agilent.AgilentInfiniium.Interop.IAgilentInfiniium).System.IO
+            With driver.System.IO
                 ' The query must be written before ReadString, which reads its reply.
                 .WriteString("*OPT?", True)
                 Console.WriteLine()
@@ -42,10 +41,10 @@ Module Module1
         End Try
 
         ' Make sure the driver is closed anyway:
-        If (CType(driver, Agilent.AgilentInfiniium.Interop.IAgilentInfiniium).Initialized) Then
+        If (driver.Initialized) Then
             Console.WriteLine()
             Console.WriteLine("Closing initialized driver...")
-            CType(driver, Agilent.AgilentInfiniium.Interop.IAgilentInfiniium).Close()
+            driver.Close()
         End If
 
         Console.WriteLine()

@@ -6,24 +6,15 @@ Namespace Ivi.Scope.Interop
 End Namespace
 
 Namespace Agilent.AgilentInfiniium.Interop
-    Public Interface IAgilentInfiniium
-        ReadOnly Property Identity As Identity
-        ReadOnly Property System As ScopeSystem
-        ReadOnly Property Utility As SimulatedScope
-        ReadOnly Property Initialized As Boolean
-        Sub Initialize(resourceName As String, idQuery As Boolean, reset As Boolean, optionString As String)
-        Sub Close()
-    End Interface
-
     Public Class AgilentInfiniium
-        Implements IAgilentInfiniium, Ivi.Scope.Interop.IIviScope
-        Public ReadOnly Property Identity As New Identity Implements IAgilentInfiniium.Identity
-        Public ReadOnly Property System As New ScopeSystem Implements IAgilentInfiniium.System
-        Public ReadOnly Property Utility As SimulatedScope = System.IO Implements IAgilentInfiniium.Utility
+        Implements Ivi.Scope.Interop.IIviScope
+        Public ReadOnly Property Identity As New Identity
+        Public ReadOnly Property System As New ScopeSystem
+        Public ReadOnly Property Utility As SimulatedScope = System.IO
         Public ReadOnly Property Measurements As New Measurements
-        Public ReadOnly Property Initialized As Boolean Implements IAgilentInfiniium.Initialized
+        Public ReadOnly Property Initialized As Boolean
 
-        Public Sub Initialize(resourceName As String, idQuery As Boolean, reset As Boolean, optionString As String) Implements IAgilentInfiniium.Initialize
+        Public Sub Initialize(resourceName As String, idQuery As Boolean, reset As Boolean, optionString As String)
             If optionString.IndexOf("Simulate=true", StringComparison.OrdinalIgnoreCase) < 0 Then
                 Throw New InvalidOperationException("No instrument at resource '" & resourceName & "'")
             End If
@@ -31,7 +22,7 @@ Namespace Agilent.AgilentInfiniium.Interop
             If reset Then Utility.Reset()
         End Sub
 
-        Public Sub Close() Implements IAgilentInfiniium.Close
+        Public Sub Close()
             _Initialized = False
         End Sub
     End Class
